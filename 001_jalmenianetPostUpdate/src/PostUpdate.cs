@@ -1,0 +1,39 @@
+using System;
+using System.Threading;
+using System.Diagnostics;
+using System.Globalization;
+
+namespace jalmenia.net.PostUpdate {
+	class PostUpdate {
+		[STAThread]
+		static void Main(string[] args) {
+			// There should be two:
+			if (args.Length != 2) {
+				return;
+			}
+
+			int pid = int.Parse(args[0]);
+			string magicToken = args[1];
+			// The lock name comes from the token, so only processes given the same token share it.
+			// Ownership is requested but not granted if another holder exists.
+			Mutex m = new Mutex(true, string.Format(CultureInfo.InvariantCulture, "WaitApplication_{0}", magicToken));
+
+			// Blocks until any other holder releases the lock.
+			m.WaitOne();
+
+			Process p = null;
+			try {
+				p = Process.GetProcessById(pid);
+			} catch {
+				// If we could not find the specified PID, quit.
+				return;
+			}
+
+			// Now wait on that process to do what it needs to do.
+			p.WaitForExit(); // so first wait for it to quit.
+
+			// Then release the mutex.
+			m.ReleaseMutex();
+		}
+	}
+}
