@@ -30,7 +30,11 @@ namespace jalmenia.net.PostUpdate {
 			}
 
 			// Now wait on that process to do what it needs to do.
-			p.WaitForExit(); // so first wait for it to quit.
+			// so first wait for it to quit. Mono's WaitForExit returns at once for a process that
+			// is not its child, so poll HasExited instead.
+			while (!p.HasExited) {
+				Thread.Sleep(100);
+			}
 
 			// Then release the mutex.
 			m.ReleaseMutex();
