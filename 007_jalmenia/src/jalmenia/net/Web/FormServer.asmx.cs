@@ -283,7 +283,7 @@ namespace jalmenia.net.Web
         {
             try
             {
-                string path = this.Server.MapPath("\\write");
+                string path = this.Server.MapPath("~/write");
                 SampleData sampleData = null;
                 try
                 {

@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" Class="jalmenia.net.Web.FormServer" %>
