@@ -48,7 +48,7 @@ Partial Public Class FormServer
 								End If
 							End If
 
-							form.DataUniqueID = "0"
+							form.DataUniqueID = "1"
 
 							form.WebLoaderEvent.WsdlUrl = Settings.FormServer
 							form.WebLoaderEvent.Operation = "GetEmployee"
@@ -205,7 +205,7 @@ Partial Public Class FormServer
 	Private Function GetSampleData() As Sample.SampleData
 		Try
 			Dim xsd As SampleData = Nothing
-			Dim dataPath As String = Server.MapPath("\write")
+			Dim dataPath As String = Server.MapPath("~/write")
 			Try
 				xsd = DirectCast(HttpContext.Current.Cache.Get("SampleData"), SampleData)
 			Catch
@@ -225,7 +225,7 @@ Partial Public Class FormServer
 
 					Dim onRemoved As New CacheItemRemovedCallback(AddressOf RemovedCallback)
 
-					HttpContext.Current.Cache.Insert("SampleDatabase", xsd, Nothing, DateTime.Now.AddMinutes(60), TimeSpan.Zero, _
+					HttpContext.Current.Cache.Insert("SampleData", xsd, Nothing, DateTime.Now.AddMinutes(60), TimeSpan.Zero, _
 					   CacheItemPriority.High, onRemoved)
 
 					Return xsd

@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" Class="jalmenia.net.Web.EmployeesVB.jalmenia.net.Web.FormServer" %>

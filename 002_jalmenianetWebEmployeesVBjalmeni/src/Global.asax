@@ -1,0 +1,1 @@
+<%@ Application Language="vb" Inherits="jalmenia.net.Web.EmployeesVB.jalmenia.net.Web.Global" %>
