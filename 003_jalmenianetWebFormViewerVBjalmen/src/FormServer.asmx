@@ -1,0 +1,1 @@
+<%@ WebService Language="vb" Class="jalmenia.net.Web.FormViewerVB.jalmenia.net.Web.FormServer" %>

@@ -1,0 +1,1 @@
+<%@ Application Language="vb" Inherits="jalmenia.net.Web.FormViewerVB.jalmenia.net.Web.Global" %>
