@@ -23,6 +23,7 @@ using jalmenia.net.ExceptionManager;
 using jalmenia.net.FrameWork.Core;
 using jalmenia.net.FrameWork.Layout;
 using jalmenia.net.FrameWork.Properties;
+using PropertyManager = jalmenia.net.FrameWork.Properties.PropertyManager;
 using jalmenia.net.FrameWork.MenuItems;
 
 namespace jalmenia.net.FrameWork
@@ -360,6 +361,11 @@ namespace jalmenia.net.FrameWork
         /// </summary>
         public void ShowContents(string fileName)
         {
+            try
+            {
+                Help.ShowHelp(this, fileName);
+            }
+            catch { }
         }
 
 		/// <summary>
