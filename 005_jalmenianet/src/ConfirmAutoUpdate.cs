@@ -9,7 +9,7 @@ namespace jalmenia.net
 	/// Lists the available updates. OK downloads them into the update folder, marks a restart and closes
 	/// with DialogResult.OK; Cancel closes with DialogResult.Cancel.
 	/// </summary>
-	internal class ConfirmAutoUpdate : Form
+	public class ConfirmAutoUpdate : Form
 	{
 		private readonly AutoUpdateConfig _AutoUpdateConfig;
 		private ListView lsvUpdates;

@@ -36,6 +36,10 @@ namespace jalmenia.net.Tests.Modul
         public void AfterInvoke(string[] args)
         {
             _Args = args;
+            if (args == null || args.Length < 2)
+            {
+                return;
+            }
             Report("args=" + string.Join(" ", args));
             ((IModulManager)_Services.GetService(typeof(IModulManager))).StatusMessage = "Probe ready";
             _Timer = new Timer();
