@@ -7,7 +7,8 @@ using jalmenia.net.FrameWork.Core;
 namespace jalmenia.net.Tests.Modul
 {
     /// <summary>
-    /// Started with the program's arguments REPORTFILE ACTION [URL]: reports the frame's title, status and bounds,
+    /// Started with the program's arguments REPORTFILE ACTION [URL]: reports the frame's title, status, bounds and what
+    /// is seen at the centre (the MDI area holding the probe) and at the foot (the status bar) of its client area,
     /// then does ACTION (run, move, about or update) and closes the frame twice.
     /// </summary>
     [Modul("Probe", "Probe Titel", MainModul = true)]
@@ -56,6 +57,8 @@ namespace jalmenia.net.Tests.Modul
             Report("title=" + frame.Text);
             Report("status=" + frameWork.StatusMessage);
             Report("bounds=" + frame.Bounds);
+            Report("atCentre=" + (frame.GetChildAtPoint(new Point(frame.ClientSize.Width / 2, frame.ClientSize.Height / 2)) == Parent));
+            Report("atFoot=" + At(frame, new Point(frame.ClientSize.Width / 2, frame.ClientSize.Height - 4)).Text);
             switch (_Args[1])
             {
                 case "move":
@@ -81,6 +84,18 @@ namespace jalmenia.net.Tests.Modul
             frame.Close();
             Report("afterFirstClose=" + frame.Text + " visible=" + frame.Visible);
             frame.Close();
+        }
+
+        /// <summary>The innermost control that a user sees at a point of the frame's client area.</summary>
+        static Control At(Form frame, Point point)
+        {
+            Control found = frame;
+            Control child;
+            while ((child = found.GetChildAtPoint(found.PointToClient(frame.PointToScreen(point)))) != null)
+            {
+                found = child;
+            }
+            return found;
         }
 
         /// <summary>Answers the update dialogs the way a user confirms them: Start, OK, OK and Close.</summary>

@@ -68,6 +68,8 @@ namespace jalmenia.net.Tests
             Assert.Contains("report.txt run\n", report);
             Assert.Contains("title=jalmenia.net - Probe Titel\n", report);
             Assert.Contains("status=Probe ready\n", report);
+            Assert.Contains("atCentre=True\n", report);
+            Assert.Contains("atFoot=Probe ready\n", report);
             Assert.Contains("afterFirstClose=jalmenia.net visible=True\n", report);
         }
 

@@ -1,5 +1,5 @@
 // Stand-in for DevComponents.DotNetBar (a commercial docking and tool bar library that no registry serves):
-// only the members the frame calls. Dock sites are plain docked controls; bars are kept in a list.
+// only the members the frame calls. Dock sites are docked controls as thick as the bars in them; bars are kept in a list.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -32,10 +32,32 @@ namespace DevComponents.DotNetBar
 		public Control Control { get; set; }
 	}
 
-	/// <summary>A docked area at one side of the form that holds bars.</summary>
+	/// <summary>
+	/// A docked area at one side of the form that holds bars. Like the real one it is as thick as the bars docked in
+	/// it, whatever size it is given: an empty site takes no room at its side.
+	/// </summary>
 	public class DockSite : Control
 	{
 		public int BackgroundImageAlpha { get; set; }
+
+		protected override void SetBoundsCore(int x, int y, int width, int height, BoundsSpecified specified)
+		{
+			bool side = Dock == DockStyle.Left || Dock == DockStyle.Right;
+			int thickness = 0;
+			foreach (Control bar in Controls)
+			{
+				thickness = Math.Max(thickness, side ? bar.Right : bar.Bottom);
+			}
+			if (side)
+			{
+				width = thickness;
+			}
+			else if (Dock == DockStyle.Top || Dock == DockStyle.Bottom)
+			{
+				height = thickness;
+			}
+			base.SetBoundsCore(x, y, width, height, specified);
+		}
 	}
 
 	public class DockTabChangeEventArgs : EventArgs

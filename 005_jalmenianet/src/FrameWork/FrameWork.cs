@@ -474,13 +474,13 @@ namespace jalmenia.net.FrameWork
 
 			this.AutoScaleBaseSize = new System.Drawing.Size(5, 13);
 			this.ClientSize = new System.Drawing.Size(800, 600);
+			// mdiClient is not added: IsMdiContainer makes the MDI client that holds the modules' forms, and Mono would show an added one over it.
 			this.Controls.AddRange(new System.Windows.Forms.Control[] {
 				this.dockSiteBottom,
 				this.dockSiteLeft,
 				this.dockSiteRight,
 				this.dockSiteTop,
-				this.statusPanel,
-				this.mdiClient});
+				this.statusPanel});
 			this.Icon = ((System.Drawing.Icon)(resources.GetObject("$this.Icon")));
 			this.IsMdiContainer = true;
 			this.MinimumSize = new System.Drawing.Size(640, 480);
