@@ -15,17 +15,17 @@ namespace jalmenia.net.PostUpdate {
 			int pid = int.Parse(args[0]);
 			string magicToken = args[1];
 			// The lock name comes from the token, so only processes given the same token share it.
-			// Ownership is requested but not granted if another holder exists.
-			Mutex m = new Mutex(true, string.Format(CultureInfo.InvariantCulture, "WaitApplication_{0}", magicToken));
+			Mutex m = new Mutex(false, string.Format(CultureInfo.InvariantCulture, "WaitApplication_{0}", magicToken));
 
-			// Blocks until any other holder releases the lock.
+			// Blocks until any other holder releases the lock, then owns it once.
 			m.WaitOne();
 
 			Process p = null;
 			try {
 				p = Process.GetProcessById(pid);
 			} catch {
-				// If we could not find the specified PID, quit.
+				// If we could not find the specified PID, release the lock and quit.
+				m.ReleaseMutex();
 				return;
 			}
 
