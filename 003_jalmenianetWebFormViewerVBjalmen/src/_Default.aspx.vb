@@ -122,10 +122,10 @@ Public Class _Default
 
                 Dim treeNodeDiv As New HtmlGenericControl("div")
                 Dim anchor As New HtmlAnchor
-                ' FullName goes into a quoted script argument unescaped, so a ' in it breaks
-                ' the link. For example, FullName F at 400x300 gives
+                ' FullName is escaped as a script string, then for the URL, which the browser
+                ' decodes before it runs the script. For example, FullName F at 400x300 gives
                 ' javascript:UpdateWebLoader('F', 400, 300);
-                Dim href As String = String.Format("javascript:UpdateWebLoader('{0}', {1}, {2});", form.FullName, form.Size.Width, form.Size.Height)
+                Dim href As String = String.Format("javascript:UpdateWebLoader('{0}', {1}, {2});", Uri.EscapeDataString(HttpUtility.JavaScriptStringEncode(form.FullName)), form.Size.Width, form.Size.Height)
                 anchor.HRef = href
                 ' The tree shows Name, but the script receives FullName.
                 anchor.Title = form.Name

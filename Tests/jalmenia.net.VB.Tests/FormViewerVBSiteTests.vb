@@ -19,6 +19,7 @@ Public Class FormViewerVBSiteTests
         Dim page As String = System.Net.WebUtility.HtmlDecode(_Site.Get("Default.aspx"))
         Assert.Contains("<div class=""RootNode"">Employees<div class=""TreeNode"">Customers<div class=""TreeNode""><a href=""javascript:UpdateWebLoader('Customers.Customer', 400, 240);""", page)
         Assert.Contains("javascript:UpdateWebLoader('Customers.Customer.Contact', 400, 200);", page)
+        Assert.Contains("javascript:UpdateWebLoader('Customers.Customer%5Cu0027s%20Notes', 400, 200);", page)
         Assert.True(page.IndexOf("TreeNode"">Customers<") < page.IndexOf("TreeNode"">Employees<"))
         Assert.True(page.IndexOf("'Employees.Employee'") < page.IndexOf("'Employees.EmployeeD'"))
         Assert.Contains("javascript:UpdateWebLoader('About', 300, 120);", page)
