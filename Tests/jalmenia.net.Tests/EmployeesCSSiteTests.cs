@@ -1,3 +1,5 @@
+using System;
+using System.IO;
 using System.Xml;
 using Xunit;
 
@@ -8,13 +10,39 @@ namespace jalmenia.net.Tests
         public EmployeesCSSite() : base("007_jalmenia/src/EmployeesCS", 8081) { }
     }
 
-    public class EmployeesCSSiteTests : IClassFixture<EmployeesCSSite>
+    /// <summary>The EmployeesCS web root copied without its sample data file.</summary>
+    public class EmployeesCSSiteWithoutData : Site
+    {
+        public EmployeesCSSiteWithoutData() : base(Copy(), 8084) { }
+
+        static string Copy()
+        {
+            string top = Path.Combine(Path.GetTempPath(), "jalmenia.net.site." + Guid.NewGuid().ToString("N"));
+            // Web.config's ProjectPath leads from the web root three folders up to the project file.
+            foreach (string folder in new[] { "007_jalmenia/src/EmployeesCS", "jalmenia.net.FormDatabase/Projects" })
+            {
+                string source = Path.Combine(RepositoryRoot, folder);
+                foreach (string file in Directory.GetFiles(source, "*", SearchOption.AllDirectories))
+                {
+                    string copy = Path.Combine(top, folder, file.Substring(source.Length + 1));
+                    Directory.CreateDirectory(Path.GetDirectoryName(copy));
+                    File.Copy(file, copy);
+                }
+            }
+            File.Delete(Path.Combine(top, "007_jalmenia/src/EmployeesCS/write/Employees.XML"));
+            return Path.Combine(top, "007_jalmenia/src/EmployeesCS");
+        }
+    }
+
+    public class EmployeesCSSiteTests : IClassFixture<EmployeesCSSite>, IClassFixture<EmployeesCSSiteWithoutData>
     {
         private readonly Site _Site;
+        private readonly Site _SiteWithoutData;
 
-        public EmployeesCSSiteTests(EmployeesCSSite site)
+        public EmployeesCSSiteTests(EmployeesCSSite site, EmployeesCSSiteWithoutData siteWithoutData)
         {
             _Site = site;
+            _SiteWithoutData = siteWithoutData;
         }
 
         [Fact]
@@ -39,6 +67,9 @@ namespace jalmenia.net.Tests
             XmlElement german = Site.Xml(_Site.Call("GetFormSwf", "projectName", "Employees", "formName", "EmployeeD"));
             Assert.Equal("German", german.SelectSingleNode("Component[@Name='cboLanguage']/@Value").Value);
             Assert.Equal("Vorname", german.SelectSingleNode("Component[@Name='lblFirstName']/@Text").Value);
+            XmlElement withoutData = Site.Xml(_SiteWithoutData.Call("GetFormSwf", "projectName", "Employees", "formName", "Employee"));
+            Assert.Equal("GetEmployee", withoutData.SelectSingleNode("WebLoaderEvent/@Operation").Value);
+            Assert.Null(withoutData.SelectSingleNode("Component/@Value"));
             XmlElement other = Site.Xml(_Site.Call("GetFormSwf", "projectName", "Employees", "formName", "Customer"));
             Assert.Equal("true", other.GetAttribute("PreserveFormatting"));
             Assert.Equal("can't find Form \"X\"", _Site.Call("GetFormSwf", "projectName", "Employees", "formName", "X"));

@@ -53,17 +53,21 @@ namespace jalmenia.net.Web
                                     employee = sampleData.GetEmployee(1);
                                 }
 
-                                if (formName == "EmployeeD")
+                                // Without sample data or employee 1 the form goes out without values.
+                                if (employee != null)
                                 {
-                                    employee.Language = "German";
-                                }
-                                else if (formName == "EmployeeE")
-                                {
-                                    employee.Language = "Spanish";
-                                }
-                                else
-                                {
-                                    employee.Language = "English";
+                                    if (formName == "EmployeeD")
+                                    {
+                                        employee.Language = "German";
+                                    }
+                                    else if (formName == "EmployeeE")
+                                    {
+                                        employee.Language = "Spanish";
+                                    }
+                                    else
+                                    {
+                                        employee.Language = "English";
+                                    }
                                 }
                                 
                                 form.DataUniqueID = "1";
