@@ -38,13 +38,16 @@ Partial Public Class FormServer
 								xcEmployee = employeeData.GetEmployee(1)
 							End If
 
-							If formName = "EmployeeD" Then
-								xcEmployee.Language = "German"
-							Else
-								If formName = "EmployeeE" Then
-									xcEmployee.Language = "Spanish"
+							' Without sample data or employee 1 the form goes out without values.
+							If Not (xcEmployee Is Nothing) Then
+								If formName = "EmployeeD" Then
+									xcEmployee.Language = "German"
 								Else
-									xcEmployee.Language = "English"
+									If formName = "EmployeeE" Then
+										xcEmployee.Language = "Spanish"
+									Else
+										xcEmployee.Language = "English"
+									End If
 								End If
 							End If
 
