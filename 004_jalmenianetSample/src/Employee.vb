@@ -14,11 +14,14 @@ Public Class Employee
         Me.Dispose(True)
     End Sub
     ''' <summary>
-    ''' Only records that disposal has happened; later calls do nothing more.
+    ''' Records that disposal has happened and releases the Image; later calls do nothing more.
     ''' </summary>
     Protected Overridable Overloads Sub Dispose(ByVal disposing As Boolean)
         If disposing AndAlso Not _Disposing Then
             _Disposing = True
+            If Not (_Image Is Nothing) Then
+                _Image.Dispose()
+            End If
         End If
     End Sub
 

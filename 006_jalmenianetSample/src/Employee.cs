@@ -406,13 +406,17 @@ namespace jalmenia.net.Sample
 
 		#region IDisposable implementation
 		/// <summary>
-		/// Only sets a flag. The Image is not released here.
+		/// Sets a flag and releases the Image read from the Photo attribute.
 		/// </summary>
 		protected virtual void Dispose(bool disposing)
 		{
 			if (disposing && !_Disposing)
 			{
 				_Disposing = true;
+				if (_Image != null)
+				{
+					_Image.Dispose();
+				}
 			}
 		}
 
