@@ -259,6 +259,7 @@ namespace jalmenia.net
         SizeF size = e.Graphics.MeasureString(_MainModul, fntMain);
 
         e.Graphics.DrawString(_MainModul, fntMain, Brushes.White, MAIN_POS_X, MAIN_POS_Y);
+        fntMain.Dispose();
 
         // show second part
         fntMain = new Font("Arial", MAIN_FONT_SIZE, FontStyle.Regular);
@@ -266,17 +267,20 @@ namespace jalmenia.net
         // text 300 wide, "jalmenia.net" starts at x 280. The width is measured from 0, not from
         // MAIN_POS_X.
         e.Graphics.DrawString("jalmenia.net", fntMain, Brushes.White, (int)size.Width - 20, MAIN_POS_Y);
+        fntMain.Dispose();
       }
       if (this._SubModul != null)
       {
         Font nftSub = new Font("Arial", SUB_FONT_SIZE, FontStyle.Regular);
         e.Graphics.DrawString(_SubModul, nftSub, Brushes.White, SUB_POS_X, SUB_POS_Y);
+        nftSub.Dispose();
       }
 
       if (this._Version != null)
       {
         Font nftSub = new Font("Arial", VERSION_FONT_SIZE, FontStyle.Regular);
         e.Graphics.DrawString(_Version, nftSub, Brushes.White, VERSION_POS_X, VERSION_POS_Y);
+        nftSub.Dispose();
       }
 
       base.OnPaint(e);

@@ -114,7 +114,7 @@ namespace jalmenia.net
       }
       else
       {
-        _AutoUpdater.ConfigURL = "http://www.updates.example/updates/form.xml";
+        _AutoUpdater.ConfigURL = "https://www.updates.example/updates/form.xml";
       }
       
 			_AutoUpdater.LatestConfigChanges = string.Empty;

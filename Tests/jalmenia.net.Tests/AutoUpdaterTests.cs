@@ -2,7 +2,10 @@ using System;
 using System.CodeDom.Compiler;
 using System.Diagnostics;
 using System.IO;
+using System.Net;
+using System.Net.Sockets;
 using System.Threading;
+using System.Threading.Tasks;
 using System.Windows.Forms;
 using Microsoft.CSharp;
 using Xunit;
@@ -68,6 +71,21 @@ namespace jalmenia.net.Tests
             AutoUpdater updater = Check("http://127.0.0.1:1/updates.xml");
             Assert.Equal(0, updater.AvailableUpdates);
             Assert.IsType<System.Net.WebException>(updater.AutoUpdateConfig.Exception);
+        }
+
+        [Fact]
+        public void WithoutAUrlTheFrameAsksForTheUpdateListOverHttps()
+        {
+            // The update dialog takes its proxy from http_proxy: a listener standing in for the proxy sees the request.
+            TcpListener proxy = new TcpListener(IPAddress.Loopback, 0);
+            proxy.Start();
+            FrameProgram program = new FrameProgram(FrameProgram.Probe);
+            Process frame = program.Start("\"" + program.ReportFile + "\" update \"\"", "http://127.0.0.1:" + ((IPEndPoint)proxy.LocalEndpoint).Port);
+            Task<TcpClient> asked = proxy.AcceptTcpClientAsync();
+            string request = asked.Wait(60000) ? new StreamReader(asked.Result.GetStream()).ReadLine() : null;
+            frame.Kill();
+            proxy.Stop();
+            Assert.Equal("CONNECT www.updates.example:443 HTTP/1.1", request);
         }
 
         [Fact]

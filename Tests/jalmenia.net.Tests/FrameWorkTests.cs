@@ -40,12 +40,16 @@ namespace jalmenia.net.Tests
             get { return Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "jalmenia.net.Tests.Modul.dll"); }
         }
 
-        public Process Start(string arguments)
+        public Process Start(string arguments, string httpProxy = null)
         {
             ProcessStartInfo start = new ProcessStartInfo("mono", "jalmenia.net.exe " + arguments);
             start.UseShellExecute = false;
             start.WorkingDirectory = Folder;
             start.EnvironmentVariables["MONO_IOMAP"] = "all";
+            if (httpProxy != null)
+            {
+                start.EnvironmentVariables["http_proxy"] = httpProxy;
+            }
             return Process.Start(start);
         }
 

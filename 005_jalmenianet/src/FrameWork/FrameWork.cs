@@ -292,8 +292,8 @@ namespace jalmenia.net.FrameWork
 			try
 			{
 				ScanForPlugins();
-				// Scans the folder again, so modules added since startup are picked up. Any
-				// failure here is swallowed and leaves the frame empty.
+				// Scans the folder again, so modules added since startup are picked up. A module
+				// that fails to start is reported as it is at startup.
 				if (_ModulManager.MainModuls != null && _ModulManager.MainModuls.Length == 1)
 				{
 					Modul modul = _ModulManager.MainModuls[0] as Modul;
@@ -306,7 +306,14 @@ namespace jalmenia.net.FrameWork
 					}
 				}
 			}
-			catch { }
+			catch (Exception e)
+			{
+				HandledExceptionManager.ShowDialog(e.Message, "Can't start modul",
+					"Restart the jalmenia.net, if the error still occurs reinstall the jalmenia.net.",
+					e,
+					MessageBoxButtons.OK,
+					MessageBoxIcon.Hand);
+			}
 		}
 
 		/// <summary>
@@ -343,6 +350,7 @@ namespace jalmenia.net.FrameWork
 				}
 			}
 			aboutBox.ShowDialog();
+			aboutBox.Dispose();
 		}
 
 		/// <summary>
@@ -567,6 +575,7 @@ namespace jalmenia.net.FrameWork
 
 					if (this._Components != null)
 					{
+						this._Components.Dispose();
 						this._Components = null;
 					}
 
@@ -765,8 +774,8 @@ namespace jalmenia.net.FrameWork
 				}
 
 				stream.Close();
-				// Decodes as ASCII, so any non-ASCII bytes in the default config turn into '?'.
-				return Encoding.ASCII.GetString(data);
+				// Decodes by the byte-order mark, else as UTF-8, and leaves the mark out.
+				return new StreamReader(new MemoryStream(data), true).ReadToEnd();
 			}
 			return string.Empty;
 		}
