@@ -7,7 +7,7 @@ namespace jalmenia.net.Tests
 {
     public class EmployeesCSSite : Site
     {
-        public EmployeesCSSite() : base("007_jalmenia/src/EmployeesCS", 8081) { }
+        public EmployeesCSSite() : base("jalmenia.net.Web.EmployeesCS/EmployeesCS", 8081) { }
     }
 
     /// <summary>The EmployeesCS web root copied without its sample data file.</summary>
@@ -18,8 +18,8 @@ namespace jalmenia.net.Tests
         static string Copy()
         {
             string top = Path.Combine(Path.GetTempPath(), "jalmenia.net.site." + Guid.NewGuid().ToString("N"));
-            // Web.config's ProjectPath leads from the web root three folders up to the project file.
-            foreach (string folder in new[] { "007_jalmenia/src/EmployeesCS", "jalmenia.net.FormDatabase/Projects" })
+            // Web.config's ProjectPath leads from the web root two folders up to the project file.
+            foreach (string folder in new[] { "jalmenia.net.Web.EmployeesCS/EmployeesCS", "jalmenia.net.FormDatabase/Projects" })
             {
                 string source = Path.Combine(RepositoryRoot, folder);
                 foreach (string file in Directory.GetFiles(source, "*", SearchOption.AllDirectories))
@@ -29,8 +29,8 @@ namespace jalmenia.net.Tests
                     File.Copy(file, copy);
                 }
             }
-            File.Delete(Path.Combine(top, "007_jalmenia/src/EmployeesCS/write/Employees.XML"));
-            return Path.Combine(top, "007_jalmenia/src/EmployeesCS");
+            File.Delete(Path.Combine(top, "jalmenia.net.Web.EmployeesCS/EmployeesCS/write/Employees.XML"));
+            return Path.Combine(top, "jalmenia.net.Web.EmployeesCS/EmployeesCS");
         }
     }
 

@@ -1,7 +1,7 @@
 Public Class EmployeesVBSite
     Inherits Site
     Public Sub New()
-        MyBase.New("002_jalmenianetWebEmployeesVBjalmeni/src", 8082)
+        MyBase.New("jalmenia.net.Web.EmployeesVB", 8082)
     End Sub
 End Class
 

@@ -1,7 +1,7 @@
 Public Class FormViewerVBSite
     Inherits Site
     Public Sub New()
-        MyBase.New("003_jalmenianetWebFormViewerVBjalmen/src", 8083)
+        MyBase.New("jalmenia.net.Web.FormViewerVB", 8083)
     End Sub
 End Class
 
