@@ -25,9 +25,9 @@ namespace jalmenia.net
                     // Deletes the wait batch file left behind by an earlier update run. A failure
                     // is ignored so startup can go on.
                     FileInfo fileInfo = new FileInfo(AutoUpdater.WaitBatName);
-                    if (((FileSystemInfo)fileInfo).Exists)
+                    if (fileInfo.Exists)
                     {
-                        File.Delete(((FileSystemInfo)fileInfo).FullName);
+                        File.Delete(fileInfo.FullName);
                     }
                 }
                 catch

@@ -514,10 +514,7 @@ namespace jalmenia.net.FrameWork
 			foreach (string file in files)
 			{
 				FileInfo fileInfo = new FileInfo(file);
-				// string.IsInterned returns null for names that are not in the intern pool, so
-				// those fall to default and are scanned. The listed names match only when the same
-				// literal is already interned, as the case labels here are.
-				switch (string.IsInterned(((FileSystemInfo)fileInfo).Name))
+				switch (fileInfo.Name)
 				{
 					case "jalmenia.net.Core.dll":
 					case "jalmenia.net.FrameWork.Core.dll":
@@ -528,7 +525,7 @@ namespace jalmenia.net.FrameWork
 					case "DevComponents.DotNetBar.dll":
 						break;
 					default:
-						_ModulManager.ScanForModuls(((FileSystemInfo)fileInfo).FullName);
+						_ModulManager.ScanForModuls(fileInfo.FullName);
 						break;
 				}
 			}
@@ -611,8 +608,8 @@ namespace jalmenia.net.FrameWork
 				// A named mutex lets only one process start the updater. If another process
 				// already created it, this returns without starting a second one.
 				bool createdNew = false;
-				string str = string.Format(CultureInfo.InvariantCulture, "WaitApplication_{0}", "jalmenia.net.exe");
-				Mutex m = new Mutex(false, str, out createdNew);
+				string mutexName = string.Format(CultureInfo.InvariantCulture, "WaitApplication_{0}", "jalmenia.net.exe");
+				Mutex m = new Mutex(false, mutexName, out createdNew);
 				if (!createdNew)
 				{
 					return;
@@ -623,7 +620,7 @@ namespace jalmenia.net.FrameWork
 				ProcessStartInfo startInfo = new ProcessStartInfo(fileName);
 				// Passes the current process id and the mutex name, so the updater can wait for
 				// this process to end.
-				startInfo.Arguments = string.Format(CultureInfo.InvariantCulture, "{0} {1}", new object[] { processId, str });
+				startInfo.Arguments = string.Format(CultureInfo.InvariantCulture, "{0} {1}", processId, mutexName);
 				startInfo.CreateNoWindow = true;
 				Process.Start(startInfo);
 			}
@@ -674,7 +671,7 @@ namespace jalmenia.net.FrameWork
 			{
 				if (e.Item.TagString != null)
 				{
-					switch (string.IsInterned(e.Item.TagString))
+					switch (e.Item.TagString)
 					{
 						case "Designer":
 							if (_LayoutManager.CurrentModul != null)
