@@ -67,7 +67,7 @@ namespace jalmenia.net.Sample
 
 				for (int i = 0; i < nodeList.Count; i++)
 				{
-					XmlNode node = (XmlNode)nodeList[i];
+					XmlNode node = nodeList[i];
 					
 					Employee item = Employee.EmployeeFromXmlNode(node);
 					
