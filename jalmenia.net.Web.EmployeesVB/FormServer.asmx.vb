@@ -27,7 +27,7 @@ Partial Public Class FormServer
 					Select Case formName
 						Case "Employee", "EmployeeD", "EmployeeE"
 							form.PreserveFormatting = False
-							Dim xcEmployee As Employee = Nothing
+							Dim employee As Employee = Nothing
 							Dim employeeData As Sample.SampleData = GetSampleData()
 							If Not (employeeData Is Nothing) Then
 								Dim employeeNames As ArrayList = New ArrayList
@@ -35,18 +35,18 @@ Partial Public Class FormServer
 									employeeNames.Add(currentEmployee.FullName)
 								Next
 								form.SetComponentValue("lstEmployees", "Items", employeeNames)
-								xcEmployee = employeeData.GetEmployee(1)
+								employee = employeeData.GetEmployee(1)
 							End If
 
 							' Without sample data or employee 1 the form goes out without values.
-							If Not (xcEmployee Is Nothing) Then
+							If Not (employee Is Nothing) Then
 								If formName = "EmployeeD" Then
-									xcEmployee.Language = "German"
+									employee.Language = "German"
 								Else
 									If formName = "EmployeeE" Then
-										xcEmployee.Language = "Spanish"
+										employee.Language = "Spanish"
 									Else
-										xcEmployee.Language = "English"
+										employee.Language = "English"
 									End If
 								End If
 							End If
@@ -60,7 +60,7 @@ Partial Public Class FormServer
 							form.WebLoaderEvent.AddParameter(WebLoaderParameterType.FormName)
 							form.WebLoaderEvent.AddParameter(WebLoaderParameterType.DataUniqueID)
 
-							Return form.SerializeToSwfXml(xcEmployee)
+							Return form.SerializeToSwfXml(employee)
 						Case Else
 							form.PreserveFormatting = True
 
@@ -131,21 +131,21 @@ Partial Public Class FormServer
 						form.SetComponentValue("lstEmployees", "Items", employeeNames)
 
 						' set component value from form
-						Dim xcEmployee As Employee = employeeData.GetEmployee(Int32.Parse(dataUniqueID))
-						If Not (xcEmployee Is Nothing) Then
+						Dim employee As Employee = employeeData.GetEmployee(Int32.Parse(dataUniqueID))
+						If Not (employee Is Nothing) Then
 							form.DataUniqueID = dataUniqueID
 							If form.Name = "EmployeeD" Then
-								xcEmployee.Language = "German"
+								employee.Language = "German"
 							Else
 								If form.Name = "EmployeeE" Then
-									xcEmployee.Language = "Spanish"
+									employee.Language = "Spanish"
 								Else
-									xcEmployee.Language = "English"
+									employee.Language = "English"
 								End If
 							End If
-							Return form.SerializeToSwfXml(xcEmployee)
+							Return form.SerializeToSwfXml(employee)
 						Else
-							Return form.SerializeToSwfXml(xcEmployee)
+							Return form.SerializeToSwfXml(employee)
 						End If
 					Else
 						Return String.Format("The form for the Language {0}" & vbLf & "is not in the FormDatabase", value)
@@ -170,22 +170,22 @@ Partial Public Class FormServer
 					Select Case formName
 						Case "Employee", "EmployeeD", "EmployeeE"
 							form.PreserveFormatting = False
-							Dim xcEmployee As Employee = Nothing
+							Dim employee As Employee = Nothing
 							Dim employeeData As Sample.SampleData = GetSampleData()
 							If Not (employeeData Is Nothing) Then
-								xcEmployee = employeeData.GetEmployee(Convert.ToInt32(dataUniqueID))
+								employee = employeeData.GetEmployee(Convert.ToInt32(dataUniqueID))
 
-								If Not (xcEmployee Is Nothing) Then
+								If Not (employee Is Nothing) Then
 									If formName = "EmployeeD" Then
-										xcEmployee.Language = "German"
+										employee.Language = "German"
 									Else
 										If formName = "EmployeeE" Then
-											xcEmployee.Language = "Spanish"
+											employee.Language = "Spanish"
 										Else
-											xcEmployee.Language = "English"
+											employee.Language = "English"
 										End If
 									End If
-									Return form.SerializeDataSourceToSwfXml(xcEmployee)
+									Return form.SerializeDataSourceToSwfXml(employee)
 								Else
 									Return (String.Format("Employee with ID {0} could not be found", dataUniqueID))
 								End If
@@ -207,31 +207,27 @@ Partial Public Class FormServer
 
 	Private Function GetSampleData() As Sample.SampleData
 		Try
-			Dim xsd As SampleData = Nothing
+			Dim sampleData As SampleData = Nothing
 			Dim dataPath As String = Server.MapPath("~/write")
 			Try
-				xsd = DirectCast(HttpContext.Current.Cache.Get("SampleData"), SampleData)
+				sampleData = DirectCast(HttpContext.Current.Cache.Get("SampleData"), SampleData)
 			Catch
 			End Try
-			If Not (xsd Is Nothing) Then
-				Return xsd
+			If Not (sampleData Is Nothing) Then
+				Return sampleData
 			End If
-			If xsd Is Nothing Then
+			If sampleData Is Nothing Then
 				Dim fiFile As FileInfo = New FileInfo(dataPath & "\Employees.XML")
 				If fiFile.Exists Then
-					xsd = New SampleData
-					xsd.ReadEmployees(fiFile.FullName)
-
-					Dim dateOut As DateTime = DateTime.Now.AddDays(1)
-
-					Dim slidingExpiration As TimeSpan = New TimeSpan(0, 0, 20)
+					sampleData = New SampleData
+					sampleData.ReadEmployees(fiFile.FullName)
 
 					Dim onRemoved As New CacheItemRemovedCallback(AddressOf RemovedCallback)
 
-					HttpContext.Current.Cache.Insert("SampleData", xsd, Nothing, DateTime.Now.AddMinutes(60), TimeSpan.Zero, _
+					HttpContext.Current.Cache.Insert("SampleData", sampleData, Nothing, DateTime.Now.AddMinutes(60), TimeSpan.Zero, _
 					   CacheItemPriority.High, onRemoved)
 
-					Return xsd
+					Return sampleData
 				End If
 				Return Nothing
 			End If
