@@ -271,16 +271,16 @@ namespace jalmenia.net
       }
       if (this._SubModul != null)
       {
-        Font nftSub = new Font("Arial", SUB_FONT_SIZE, FontStyle.Regular);
-        e.Graphics.DrawString(_SubModul, nftSub, Brushes.White, SUB_POS_X, SUB_POS_Y);
-        nftSub.Dispose();
+        Font fntSub = new Font("Arial", SUB_FONT_SIZE, FontStyle.Regular);
+        e.Graphics.DrawString(_SubModul, fntSub, Brushes.White, SUB_POS_X, SUB_POS_Y);
+        fntSub.Dispose();
       }
 
       if (this._Version != null)
       {
-        Font nftSub = new Font("Arial", VERSION_FONT_SIZE, FontStyle.Regular);
-        e.Graphics.DrawString(_Version, nftSub, Brushes.White, VERSION_POS_X, VERSION_POS_Y);
-        nftSub.Dispose();
+        Font fntVersion = new Font("Arial", VERSION_FONT_SIZE, FontStyle.Regular);
+        e.Graphics.DrawString(_Version, fntVersion, Brushes.White, VERSION_POS_X, VERSION_POS_Y);
+        fntVersion.Dispose();
       }
 
       base.OnPaint(e);

@@ -734,7 +734,7 @@ namespace jalmenia.net.FrameWork
 		}
 
 		/// <summary>
-		/// Called on StaturMeddage Changed
+		/// Called on StatusMessage changed.
 		/// </summary>
 		private void OnModulManagerStatusMessageChanged(string statusMessage)
 		{
